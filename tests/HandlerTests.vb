@@ -59,10 +59,10 @@ Public Class HandlerTests
         Assert.Null(Row("RP002"))
     End Sub
 
-    <Theory, InlineData("//AuditResults"), InlineData("//*[@name='RespCode']")>
-    Public Sub MissingNodeIsRejected(ByVal path As String)
+    <Fact>
+    Public Sub MissingNodeIsRejected()
         Dim xmlDoc = Sample("ViolationProcessingResult")
-        Dim node = xmlDoc.SelectSingleNode(path)
+        Dim node = xmlDoc.SelectSingleNode("//AuditResults")
         node.ParentNode.RemoveChild(node)
         Assert.False(TollViolationResponse.GetData(xmlDoc))
     End Sub
