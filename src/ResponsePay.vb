@@ -4,13 +4,12 @@ Public Class ResponsePay
     Public Shared Function GetData(ByVal xmlDoc As Xml.XmlDocument) As Boolean
         Try
             'lay du lieu nhan ve tu TMS
-            Dim Head, Body, Content, tagNode, Items, MessageBody As Xml.XmlNode
+            Dim Head, Body, Content, Items As Xml.XmlNode
             ' Children are taken by position (header 0, Priceds 2, Items 3). Another order or a
             ' missing node throws, and the catch returns False.
             Head = xmlDoc.GetElementsByTagName("etc:RespPay").Item(0)
             Body = Head.ChildNodes(0) 'MessageHeader
             Content = Head.ChildNodes(2) 'Priceds
-            MessageBody = Content.ChildNodes(0) 'Priced
             Items = Head.ChildNodes(3) 'Items
             ' A missing attribute throws too, so every attribute read here is required.
             Dim msgId = Body.Attributes("msgId").Value
@@ -28,7 +27,7 @@ Public Class ResponsePay
             If result <> "SUCCESS" AndAlso result <> "ACCEPTED" Then : Return True : End If
 
             ' Reached only for SUCCESS or ACCEPTED. Any other result returns True without saving.
-            Dim row, rowpromo, tagValue, tagInfos, lanes As Xml.XmlNode
+            Dim row, tagValue, tagInfos As Xml.XmlNode
             row = Items.ChildNodes(0)
             tagInfos = Items.ChildNodes(1)
             tagValue = tagInfos.ChildNodes(0)
