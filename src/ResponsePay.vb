@@ -33,7 +33,7 @@ Public Class ResponsePay
             tagValue = tagInfos.ChildNodes(0)
             Dim tagId = tagInfos.Attributes("tagId").Value
 
-            Dim FareTypeValue = row.Attributes("TollFare").Value
+            Dim TollFare = row.Attributes("TollFare").Value
             ' The three vehicle values are read by position 0, 1 and 2 under the first child of
             ' the tag info.
             Dim VEHICLECLASS = tagValue.ChildNodes(0).Attributes("value").Value
@@ -47,7 +47,7 @@ Public Class ResponsePay
                          DAL.GetSqlParam("@transId", SqlDbType.VarChar, 50, transId), _
                          DAL.GetSqlParam("@result", SqlDbType.VarChar, 50, result), _
                          DAL.GetSqlParam("@tagId", SqlDbType.VarChar, 50, tagId), _
-                         DAL.GetSqlParam("@TollFare", SqlDbType.VarChar, 50, FareTypeValue), _
+                         DAL.GetSqlParam("@TollFare", SqlDbType.VarChar, 50, TollFare), _
                          DAL.GetSqlParam("@VEHICLECLASS", SqlDbType.VarChar, 50, VEHICLECLASS), _
                          DAL.GetSqlParam("@REGNUMBER", SqlDbType.VarChar, 50, REGNUMBER), _
                          DAL.GetSqlParam("@COMVEHICLE", SqlDbType.VarChar, 50, COMVEHICLE) _

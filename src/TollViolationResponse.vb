@@ -12,11 +12,11 @@ Public Class TollViolationResponse
             ' namespace.
             Dim Body As Xml.XmlNode = Head.SelectSingleNode("Head")
             Dim Content As Xml.XmlNode = Head.SelectSingleNode("AuditResults")
-            Dim resCodeDetail As Xml.XmlNode = XmlDataProcess.GetValueFromSameNodes(Content, "name", "TransactionDetails")
+            Dim transDetails As Xml.XmlNode = XmlDataProcess.GetValueFromSameNodes(Content, "name", "TransactionDetails")
 
             Dim msgId = Body.Attributes("msgId").Value
             Dim ts = Convert.ToDateTime(Body.Attributes("ts").Value)
-            Dim transId = XmlDataProcess.GetValueFromSameNodes(resCodeDetail, "name", "TrasactionId").Attributes("value").Value
+            Dim transId = XmlDataProcess.GetValueFromSameNodes(transDetails, "name", "TrasactionId").Attributes("value").Value
             Dim result = XmlDataProcess.GetValueFromSameNodes(Content, "name", "ImageReviewResult").Attributes("value").Value
             Dim respCode = XmlDataProcess.GetValueFromSameNodes(Content, "name", "RespCode").Attributes("value").Value
 
